@@ -582,7 +582,7 @@ Public Class Probe
     Private Function IsToLeft(Nearest As Point3DCNC, Original As Point2D) As Boolean
         Dim dCompare As Double = 0
         Dim dVal As Double? = Original.X - Nearest.X
-        Return dVal > dCompare
+        Return dVal >= dCompare
     End Function
 
     Private Function IsToTop(Nearest As Point3DCNC, Original As Point2D) As Boolean

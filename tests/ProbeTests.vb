@@ -50,6 +50,13 @@ Public Class ProbeTests
     End Sub
 
     <Fact>
+    Public Sub LeftEdgeIsInterpolatedBetweenRows()
+        Dim asOut() As String = Level(New Probe(New Rectangle2D(0, 0, 20, 20), 10), "G0 Z2", "G0 X0 Y5", "G1 Z-0.1")
+        Assert.Equal("#1 = [#500 + 0.50000 * #503 - 0.50000 * #500]", asOut(2))
+        Assert.Equal("#3 = [#1 + 0.00000 * #2 - 0.00000 * #1] - 0.1000", asOut(4))
+    End Sub
+
+    <Fact>
     Public Sub MovesAboveZeroAndOtherLinesAreUnchanged()
         Dim asOut() As String = Level(New Probe(New Rectangle2D(0, 0, 20, 20), 10), "G0 Z2", "G1 X15 Y5", "G1 Z-1", "M3 S1000")
         Assert.Equal({"G0 Z2", "G1 X15 Y5", "M3 S1000"}, {asOut(0), asOut(1), asOut(6)})
