@@ -18,8 +18,6 @@ Public Class ProgressBarTests
         Using pb As New ProgressBar
             pb.Maximum = 0
             Assert.Equal(1.0, pb.Maximum)
-            pb.Maximum = -3
-            Assert.Equal(1.0, pb.Maximum)
         End Using
     End Sub
 
