@@ -174,7 +174,7 @@ Public Class GCode
             Loop
         ElseIf Left(sLine, 1) = "[" Then
             ' This scans until the brackets balance and drops spaces, so "[1 + #2] X3" gives
-            ' "[1+#2]" and leaves "X3".
+            ' "[1+#2]" and leaves "X3". A missing "]" gives an error word and clears the line.
             Do
                 If Mid(sLine, bChar, 1) = "[" Then
                     iBraces += 1
@@ -183,9 +183,14 @@ Public Class GCode
                 End If
                 If Not Mid(sLine, bChar, 1) = " " Then sWord = sWord & Mid(sLine, bChar, 1)
                 bChar += 1
-            Loop Until iBraces = 0
-            sResult = sWord
-            sLine = Mid(sLine, bChar)
+            Loop Until iBraces = 0 Or bChar > Len(sLine)
+            If iBraces = 0 Then
+                sResult = sWord
+                sLine = Mid(sLine, bChar)
+            Else
+                sResult = "** Expression error: ']' not found."
+                sLine = ""
+            End If
         Else
             '   Unknown value for a parameter: error
             sResult = "** Expression error: WTF?!"

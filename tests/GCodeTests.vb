@@ -11,6 +11,7 @@ Public Class GCodeTests
         Assert.Equal({"G1", "X** Expression error: decimals"}, GCode.LineBreaker("G1 X1.2.3 Y4"))
         Assert.Equal({"G1", "** Word error: ')' not found."}, GCode.LineBreaker("G1 (open X1"))
         Assert.Equal({"** Word error: '=' not found."}, GCode.LineBreaker("#1 2"))
+        Assert.Equal({"G1", "X** Expression error: ']' not found."}, GCode.LineBreaker("G1 X[1+[2] Y4"))
     End Sub
 
     <Fact>
