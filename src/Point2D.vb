@@ -107,9 +107,9 @@ Public Class Point2D
         myNumberFormat.NumberDecimalDigits = _ToStringDecimals
         myNumberFormat.NumberDecimalSeparator = "."
         If value.HasValue Then
-            ' The "N" format also adds en-US thousands separators: 1234.5 with 4 decimals gives
-            ' "1,234.5000".
-            d2s = IIf(value.HasValue, value.Value.ToString("N", myNumberFormat), "(null)")
+            ' The "F" format adds no thousands separators: 1234.5 with 4 decimals gives
+            ' "1234.5000".
+            d2s = IIf(value.HasValue, value.Value.ToString("F", myNumberFormat), "(null)")
         Else
             ' An unset coordinate prints as "(null)" instead of throwing.
             d2s = "(null)"

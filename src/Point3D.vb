@@ -135,8 +135,8 @@ Public Class Point3D
 
     ''' <summary>
     ''' Uses a fresh en-US culture so that output never depends on the machine's regional settings.
-    ''' Its NumberFormat is writable because the instance is new. "N" pads to the set number of
-    ''' decimals, so 2 becomes "2.0000". It also groups thousands, so 1234.5 becomes "1,234.5000".
+    ''' Its NumberFormat is writable because the instance is new. "F" pads to the set number of
+    ''' decimals, so 2 becomes "2.0000". It groups no thousands, so 1234.5 becomes "1234.5000".
     ''' </summary>
     Private Function d2s(ByRef value As Double?) As String
         Dim ci As New Globalization.CultureInfo("en-US", False)
@@ -144,7 +144,7 @@ Public Class Point3D
         nfi.NumberDecimalDigits = _ToStringDecimals
         nfi.NumberDecimalSeparator = "."
         If value.HasValue Then
-            Return IIf(value.HasValue, value.Value.ToString("N", nfi), "(null)")
+            Return IIf(value.HasValue, value.Value.ToString("F", nfi), "(null)")
         Else
             Return "(null)"
         End If

@@ -158,7 +158,7 @@ Public Class Point3DCNC
         nfi.NumberDecimalDigits = _ToStringDecimals
         nfi.NumberDecimalSeparator = "."
         If value.HasValue Then
-            Return IIf(value.HasValue, value.Value.ToString("N", nfi), "(null)")
+            Return IIf(value.HasValue, value.Value.ToString("F", nfi), "(null)")
         Else
             Return "(null)"
         End If

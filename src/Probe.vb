@@ -298,12 +298,12 @@ Public Class Probe
         ' A missing value is written as the literal text "Nothing".
         If Not value.HasValue Then Return "Nothing"
         Dim dV As Double = value
-        ' An en-US format with "." keeps output independent of the machine culture. The "N" format
-        ' also groups thousands with ",".
+        ' An en-US format with "." keeps output independent of the machine culture. The "F" format
+        ' groups no thousands, so the numbers stay valid in G-code.
         Dim sCInfo As Globalization.NumberFormatInfo = New Globalization.CultureInfo("en-US", False).NumberFormat
         sCInfo.NumberDecimalDigits = _ToStringDecimals
         sCInfo.NumberDecimalSeparator = "."
-        Return dV.ToString("N", sCInfo)
+        Return dV.ToString("F", sCInfo)
     End Function
 
     Private Function d2s(value As Double?, iDecimals As Integer) As String
@@ -312,7 +312,7 @@ Public Class Probe
         Dim sCInfo As Globalization.NumberFormatInfo = New Globalization.CultureInfo("en-US", False).NumberFormat
         sCInfo.NumberDecimalDigits = iDecimals
         sCInfo.NumberDecimalSeparator = "."
-        Return dV.ToString("N", sCInfo)
+        Return dV.ToString("F", sCInfo)
     End Function
 
     ''' <summary>

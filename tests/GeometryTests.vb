@@ -27,6 +27,9 @@ Public Class GeometryTests
         Assert.Equal(" X1.0000 Y2.0000", New Point3D(1, 2, Nothing).ToString("gxy"))
         Assert.Equal(" X1.5000 Y(null) Z#500", New Point3DCNC(1.5, Nothing, "#500").ToString())
         Assert.Equal(" X1.0000 Y(null)", New Point2D(1, Nothing).ToString("GCO"))
+        Assert.Equal("1234.5000,-1000.0000,2000.0000", New Point3D(1234.5, -1000, 2000).ToString("CO"))
+        Assert.Equal(" X1234.5000 Y1000.0000 Z#3", New Point3DCNC(1234.5, 1000, "#3").ToString())
+        Assert.Equal(" X1234.5000 Y1000.0000", New Point2D(1234.5, 1000).ToString())
     End Sub
 
 End Class

@@ -28,6 +28,8 @@ Public Class ProbeTests
         Assert.Equal("G00 Z10.0000" & vbNewLine & "G00 X20.0000 Y10.0000" & vbNewLine & "G00 Z1.0000" & vbNewLine &
                      "G31 Z-2.0000 F40" & vbNewLine & "M310" & vbNewLine & "#505=#9" & vbNewLine & vbNewLine, oProbe.CreateProbeCode(2, 1))
         Assert.Contains("#8=505" & vbNewLine & "M311" & vbNewLine, oProbe.CreateFooter)
+        oProbe.ZSafe = 1500
+        Assert.StartsWith("G00 Z1500.0000" & vbNewLine, oProbe.CreateFooter)
     End Sub
 
     <Fact>
