@@ -151,7 +151,8 @@ Public Class Point3D
     End Function
 
     ''' <summary>
-    ''' Exact comparison of all three coordinates, with no tolerance applied.
+    ''' Exact comparison of all three coordinates, with no tolerance applied. Two unset coordinates
+    ''' are equal, and an unset one differs from a set one.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
         If (obj Is Nothing) Then
@@ -162,7 +163,7 @@ Public Class Point3D
             Return False
         End If
 
-        Return (_dX = DirectCast(obj, Point3D).X And _dY = DirectCast(obj, Point3D).Y And _dZ = DirectCast(obj, Point3D).Z)
+        Return (_dX.Equals(DirectCast(obj, Point3D).X) And _dY.Equals(DirectCast(obj, Point3D).Y) And _dZ.Equals(DirectCast(obj, Point3D).Z))
     End Function
 #End Region
 

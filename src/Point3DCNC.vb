@@ -97,8 +97,8 @@ Public Class Point3DCNC
         End If
 
         ' Requires an exact X and Y match and an ordinal match of the Z text. Tolerance is not
-        ' used here, unlike in CompareTo.
-        Return (_dX = DirectCast(obj, Point3DCNC).X And _dY = DirectCast(obj, Point3DCNC).Y And _sZ.Equals(DirectCast(obj, Point3DCNC).Z))
+        ' used here, unlike in CompareTo. Two unset coordinates are equal.
+        Return (_dX.Equals(DirectCast(obj, Point3DCNC).X) And _dY.Equals(DirectCast(obj, Point3DCNC).Y) And _sZ.Equals(DirectCast(obj, Point3DCNC).Z))
     End Function
 
     ''' <summary>

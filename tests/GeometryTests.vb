@@ -22,6 +22,13 @@ Public Class GeometryTests
     End Sub
 
     <Fact>
+    Public Sub EqualsComparesUnsetCoordinates()
+        Assert.True(New Point3D(New Point2D(1, 2)).Equals(New Point3D(1, 2, Nothing)))
+        Assert.False(New Point3D(1, 2, Nothing).Equals(New Point3D(1, 2, 0)))
+        Assert.False(New Point3DCNC(Nothing, 2, "#1").Equals(New Point3DCNC(1, 2, "#1")))
+    End Sub
+
+    <Fact>
     Public Sub FormatsAndNullCoordinates()
         Assert.Equal(" X1.0000 Y(null) Z2.5000", New Point3D(1, Nothing, 2.5).ToString())
         Assert.Equal(" X1.0000 Y2.0000", New Point3D(1, 2, Nothing).ToString("gxy"))
