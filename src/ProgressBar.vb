@@ -103,6 +103,10 @@ Public Class ProgressBar
 
             dMax = dValue 'Set the maximum value.
 
+            ' Setting the value again clamps it to the new maximum and updates the label and the
+            ' fill width.
+            Me.Value = dCurrent
+
             'Redraws the ProgressBar.
             Me.Invalidate()
 

@@ -14,10 +14,15 @@ Public Class ProgressBarTests
     End Sub
 
     <Fact>
-    Public Sub MaximumOfZeroOrLessIsOne()
+    Public Sub MaximumOfZeroOrLessIsOneAndRescalesValue()
         Using pb As New ProgressBar
             pb.Maximum = 0
             Assert.Equal(1.0, pb.Maximum)
+            pb.Value = 1
+            pb.Maximum = 4
+            Assert.Equal({1.0, "25%"}, {pb.Value, pb.Controls(0).Text})
+            pb.Maximum = 0.5
+            Assert.Equal({0.5, "100%"}, {pb.Value, pb.Controls(0).Text})
         End Using
     End Sub
 
