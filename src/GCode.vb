@@ -254,8 +254,9 @@ Public Class GCode
         ' order at the end.
         sOrder = "GMXYZABCIJQRPHFST"
         sList = ""
+        ' An empty word stands as a space, so each letter's place in sList stays its word's index.
         For Each sWord In asWords
-            sList = sList & Left(sWord, 1).ToUpper
+            sList = sList & IIf(sWord = "", " ", Left(sWord, 1).ToUpper)
         Next
         ' Example: {"F100","X1","G1"} becomes {"G1","X1","F100"}.
         For I = 1 To Len(sOrder)
