@@ -23,9 +23,10 @@ Public Class MainForm
             Dim asWords() As String = GCode.LineBreaker(asLines(i))
             If Not GCode.GCodeCheck(Join(asWords, ",")) Then sUnsupported &= "Line " & (i + 1).ToString & ": " & asLines(i) & vbNewLine
             oProbe.ExecLine(asWords)
-            ' The same Z that GenMillFile takes: the line's own Z word, else the virtual Z.
+            ' The same Z that GenMillFile takes: the line's own Z word, else the virtual Z. Only the
+            ' codes that ExecLine marks for levelling count, so a G21 at the start adds no origin.
             Dim dZ As Double? = If(oProbe.LastVirtual3D.Z, oProbe.VirtualCoord.Z)
-            If dZ <= 0 Then rectArea.Add(oProbe.VirtualCoord.X, oProbe.VirtualCoord.Y)
+            If dZ <= 0 And InStr("@G0@G00@G1@G01@G73@G83@", "@" & asWords(0) & "@") > 0 Then rectArea.Add(oProbe.VirtualCoord.X, oProbe.VirtualCoord.Y)
             ProgressBar1.Value = i + 1
         Next
         ShowArea()

@@ -35,9 +35,9 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub UnsupportedLineIsReportedAndFileStillLoads()
-        Dim sPath As String = WriteGCode("G1 Z-1", "G2 X10 Y10 I5 J0", "G1 X20")
+        Dim sPath As String = WriteGCode("G1 Z-1", "G2 X10 Y40 I5 J0", "G1 X20 Y10")
         Using frm As New MainForm
-            Assert.Equal("Line 2: G2 X10 Y10 I5 J0" & vbNewLine, frm.LoadGCode(sPath))
+            Assert.Equal("Line 2: G2 X10 Y40 I5 J0" & vbNewLine, frm.LoadGCode(sPath))
             frm.SaveProbeFile(sPath)
         End Using
         Assert.Contains("#8=505" & vbNewLine, IO.File.ReadAllText(sPath))
