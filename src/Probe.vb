@@ -181,10 +181,10 @@ Public Class Probe
     End Sub
 
     Public Shared Function CreateProbePoints(X As Double, Y As Double, W As Double, H As Double, Spacing As Double) As Point3DCNC(,)
-        ' This counts intervals, not points. The spacing is then stretched so the grid spans
-        ' exactly W. For W 47 and Spacing 10: 4 intervals of 11.75 give 5 columns.
-        Dim iPW As Integer = Int(W / Spacing)
-        Dim iPH As Integer = Int(H / Spacing)
+        ' This counts intervals, not points, and at least one. The spacing is then stretched so
+        ' the grid spans exactly W. For W 47 and Spacing 10: 4 intervals of 11.75 give 5 columns.
+        Dim iPW As Integer = Math.Max(Int(W / Spacing), 1)
+        Dim iPH As Integer = Math.Max(Int(H / Spacing), 1)
         Dim iPC As Integer
         Dim dSW As Double = W / iPW
         Dim dSH As Double = H / iPH

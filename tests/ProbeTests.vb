@@ -16,6 +16,8 @@ Public Class ProbeTests
         Dim aPoints(,) As Point3DCNC = Probe.CreateProbePoints(0, 0, 47, 30, 10)
         Assert.Equal({4, 3}, {UBound(aPoints, 1), UBound(aPoints, 2)})
         Assert.Equal(" X11.7500 Y20.0000 Z#511", aPoints(1, 2).ToString())
+        aPoints = Probe.CreateProbePoints(0, 5, 8, 0, 10)
+        Assert.Equal(" X8.0000 Y5.0000 Z#503", aPoints(1, 1).ToString())
     End Sub
 
     <Fact>
