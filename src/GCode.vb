@@ -117,7 +117,7 @@ Public Class GCode
     ''' bracketed expression.
     ''' </summary>
     Public Shared Function ExpressionFromLine(ByRef Line As String) As String
-        Dim bChar As Integer = 1
+        Dim iChar As Integer = 1
         Dim sWord As String
         Dim sLine As String
         Dim sResult As String
@@ -176,17 +176,17 @@ Public Class GCode
             ' This scans until the brackets balance and drops spaces, so "[1 + #2] X3" gives
             ' "[1+#2]" and leaves "X3". A missing "]" gives an error word and clears the line.
             Do
-                If Mid(sLine, bChar, 1) = "[" Then
+                If Mid(sLine, iChar, 1) = "[" Then
                     iBraces += 1
-                ElseIf Mid(sLine, bChar, 1) = "]" Then
+                ElseIf Mid(sLine, iChar, 1) = "]" Then
                     iBraces -= 1
                 End If
-                If Not Mid(sLine, bChar, 1) = " " Then sWord = sWord & Mid(sLine, bChar, 1)
-                bChar += 1
-            Loop Until iBraces = 0 Or bChar > Len(sLine)
+                If Not Mid(sLine, iChar, 1) = " " Then sWord = sWord & Mid(sLine, iChar, 1)
+                iChar += 1
+            Loop Until iBraces = 0 Or iChar > Len(sLine)
             If iBraces = 0 Then
                 sResult = sWord
-                sLine = Mid(sLine, bChar)
+                sLine = Mid(sLine, iChar)
             Else
                 sResult = "** Expression error: ']' not found."
                 sLine = ""

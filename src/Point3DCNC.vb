@@ -107,8 +107,8 @@ Public Class Point3DCNC
     ''' compares below 0.03.
     ''' </summary>
     Public Function CompareTo(p3dcnc As Point3DCNC) As Integer
-        Dim tmpr As Integer = Compare(_dY, p3dcnc.Y)
-        Return IIf(tmpr = 0, Compare(_dX, p3dcnc.X), tmpr)
+        Dim iCompareY As Integer = Compare(_dY, p3dcnc.Y)
+        Return IIf(iCompareY = 0, Compare(_dX, p3dcnc.X), iCompareY)
     End Function
 
     ''' <summary>

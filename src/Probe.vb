@@ -538,18 +538,18 @@ Public Class Probe
     ''' <param name="IsLeft">Which column? True if left, False if right</param>
     ''' <param name="IsTop">Which Row? True if top, False if bottom</param>
     Private Function FindPoint(PointToFind As Point3DCNC, IsLeft As Boolean, IsTop As Boolean) As Point3DCNC
-        Dim p2dTofInd As Point2D = PointToFind.ToPoint2d
-        Dim p3dcNearest As Point3DCNC = NearestPoint(p2dTofInd)
-        Dim bIsOutside As Boolean = (Not IsPointInside(p2dTofInd))
+        Dim p2dToFind As Point2D = PointToFind.ToPoint2d
+        Dim p3dcNearest As Point3DCNC = NearestPoint(p2dToFind)
+        Dim bIsOutside As Boolean = (Not IsPointInside(p2dToFind))
         ' Outside the probed rectangle, all four corners resolve to the nearest grid point, so
         ' height is held at the edge value.
         If bIsOutside Then Return p3dcNearest
-        Dim iCol As Integer = NearestColumn(p2dTofInd)
-        Dim iRow As Integer = NearestRow(p2dTofInd)
-        Dim bchkLeft As Boolean = IsToLeft(p3dcNearest, p2dTofInd)
+        Dim iCol As Integer = NearestColumn(p2dToFind)
+        Dim iRow As Integer = NearestRow(p2dToFind)
+        Dim bchkLeft As Boolean = IsToLeft(p3dcNearest, p2dToFind)
         ' IsToTop is true when the point lies below the nearest node in Y. Top therefore means
         ' larger Y, which is a higher row index.
-        Dim bchkRight As Boolean = IsToTop(p3dcNearest, p2dTofInd)
+        Dim bchkTop As Boolean = IsToTop(p3dcNearest, p2dToFind)
         If bchkLeft And Not IsLeft Then
             'NearestCol should be incremented
             iCol += 1
@@ -558,10 +558,10 @@ Public Class Probe
             iCol -= 1
         End If
 
-        If bchkRight And Not IsTop Then
+        If bchkTop And Not IsTop Then
             'NearestRow should be decremented
             iRow -= 1
-        ElseIf Not bchkRight And IsTop Then
+        ElseIf Not bchkTop And IsTop Then
             'NearestRow should be incremented
             iRow += 1
         End If
