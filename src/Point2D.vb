@@ -76,10 +76,6 @@ Public Class Point2D
     ''' </summary>
     Public Overloads Function ToString(format As String) As String
         Dim sResult As String = ""
-        Dim myNumberFormat As NumberFormatInfo = New CultureInfo("en-US", False).NumberFormat
-
-        myNumberFormat.NumberDecimalDigits = _ToStringDecimals
-        myNumberFormat.NumberDecimalSeparator = "."
         Select Case format.ToUpper
             Case "X"
                 sResult = d2s(_dX)
@@ -109,7 +105,7 @@ Public Class Point2D
         If value.HasValue Then
             ' The "F" format adds no thousands separators: 1234.5 with 4 decimals gives
             ' "1234.5000".
-            d2s = IIf(value.HasValue, value.Value.ToString("F", myNumberFormat), "(null)")
+            d2s = value.Value.ToString("F", myNumberFormat)
         Else
             ' An unset coordinate prints as "(null)" instead of throwing.
             d2s = "(null)"

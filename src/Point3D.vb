@@ -110,10 +110,6 @@ Public Class Point3D
 
     Public Overloads Function ToString(ByVal format As String) As String
         Dim returnString As String = ""
-        Dim ci As New Globalization.CultureInfo("en-US", False)
-        Dim nfi As Globalization.NumberFormatInfo = ci.NumberFormat
-        nfi.NumberDecimalDigits = _ToStringDecimals
-        nfi.NumberDecimalSeparator = "."
 
         ' Format codes are case-insensitive. The G codes prefix each value with a space and its
         ' axis letter, as machine-code words. CO joins the values with commas.
@@ -144,7 +140,7 @@ Public Class Point3D
         nfi.NumberDecimalDigits = _ToStringDecimals
         nfi.NumberDecimalSeparator = "."
         If value.HasValue Then
-            Return IIf(value.HasValue, value.Value.ToString("F", nfi), "(null)")
+            Return value.Value.ToString("F", nfi)
         Else
             Return "(null)"
         End If

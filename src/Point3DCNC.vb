@@ -129,10 +129,6 @@ Public Class Point3DCNC
 
     Public Overloads Function ToString(ByVal format As String) As String
         Dim returnString As String = ""
-        Dim ci As New Globalization.CultureInfo("en-US", False)
-        Dim nfi As Globalization.NumberFormatInfo = ci.NumberFormat
-        nfi.NumberDecimalDigits = _ToStringDecimals
-        nfi.NumberDecimalSeparator = "."
         ' Z is emitted exactly as stored. ToStringDecimals applies only to X and Y.
         Select Case format.ToUpper
             Case "X" : returnString = d2s(_dX)
@@ -158,7 +154,7 @@ Public Class Point3DCNC
         nfi.NumberDecimalDigits = _ToStringDecimals
         nfi.NumberDecimalSeparator = "."
         If value.HasValue Then
-            Return IIf(value.HasValue, value.Value.ToString("F", nfi), "(null)")
+            Return value.Value.ToString("F", nfi)
         Else
             Return "(null)"
         End If
