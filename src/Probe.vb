@@ -493,8 +493,8 @@ Public Class Probe
         Dim p3dcStep2 As Point3DCNC = InterpolateY(FindBLPoint(p3dcStep1), FindTLPoint(p3dcStep1), p3dcStep1)
         Dim p3dcStep3 As Point3DCNC = InterpolateY(FindBRPoint(p3dcStep1), FindTRPoint(p3dcStep1), p3dcStep1)
 
-        AddToStringArray(GenLines, "#1 = " & p3dcStep2.Z)
-        AddToStringArray(GenLines, "#2 = " & p3dcStep3.Z)
+        AddToStringArray(GenLines, _sVTemp1 & " = " & p3dcStep2.Z)
+        AddToStringArray(GenLines, _sVTemp2 & " = " & p3dcStep3.Z)
         ' Replacing the Z text with #1 and #2 keeps the X expression short instead of nesting both
         ' Y expressions.
         p3dcStep2.Z = _sVTemp1
@@ -505,7 +505,7 @@ Public Class Probe
 
         ' The sign is chosen so the line reads "- 0.1000" rather than "+ -0.1000". Cut depth is
         ' added on top of the interpolated surface.
-        AddToStringArray(GenLines, "#3 = " & p3dcStep1.Z & IIf(dZPos < 0, " - ", " + ") & d2s(Math.Abs(dZPos)))
+        AddToStringArray(GenLines, _sVTempZ & " = " & p3dcStep1.Z & IIf(dZPos < 0, " - ", " + ") & d2s(Math.Abs(dZPos)))
 
         Return p3dcStep1
     End Function
